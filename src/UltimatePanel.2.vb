@@ -22,20 +22,6 @@ Partial Public Class UltimatePanel
 
 #Region " Private Properties "
 
-    Private _panelScriptPath As String
-    Private _panelCssFile As String
-    Private _panelHighlightPath As String
-    Private _panelPathFindingMethod As String
-    Private _panelSelectedItemID As String
-    Private _panelAutoScrollHorizontal As String
-    Private _panelAutoScrollVertical As String
-    Private _panelAutoScrollTimeout As String
-    Private _panelSmoothTimeout As String
-    Private _panelSmoothIncrement As String
-    Private _panelClientPersistence As String
-    Private _panelMultiGroupOpen As String
-    Private _panelGroupDrag As String
-
 #End Region
 
 #Region " Public Properties "

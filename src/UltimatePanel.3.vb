@@ -16,59 +16,6 @@ Partial Public Class UltimatePanel
 
 #Region " Private Properties "
 
-    Private _panelImagePath As String
-    Private _panelEmbedCssFile As String
-    Private _panelBaseURL As String
-    Private _panelCurrentUser As String
-    Private _panelCurrentUserSessionVar As String
-    Private _panelTargetFrame As String
-    Private _panelDisableSelectedItem As String
-    Private _panelGroupHeaderCssClass As String
-    Private _panelGroupHeaderOpenCssClass As String
-    Private _panelGroupHeaderSelectCssClass As String
-    Private _panelDisabledGroupHeaderCssClass As String
-    Private _panelGroupHeaderHeight As String
-    Private _panelGroupHeaderLeftIcon As String
-    Private _panelGroupHeaderLeftIconOpen As String
-    Private _panelGroupHeaderLeftIconWidth As String
-    Private _panelGroupHeaderRightIcon As String
-    Private _panelGroupHeaderRightIconOpen As String
-    Private _panelShowHideItemImage As String
-    Private _panelShowHideItemImageOver As String
-    Private _panelShowHideItemCssClass As String
-    Private _panelShowHideItemOverCssClass As String
-    Private _panelShowHideItemVerticalAlign As String
-    Private _panelDefaultDisabledItemCssClass As String
-    Private _panelDefaultItemCssClass As String
-    Private _panelDefaultItemOverCssClass As String
-    Private _panelDefaultItemSelectCssClass As String
-    Private _panelDefaultItemApplyCaptionOnly As String
-    Private _panelDefaultItemNowrap As String
-    Private _panelDefaultItemAlign As String
-    Private _panelDefaultItemOver As String
-    Private _panelDefaultItemWidth As String
-    Private _panelDefaultItemHeight As String
-    Private _panelDefaultLeftIcon As String
-    Private _panelDefaultLeftIconClosed As String
-    Private _panelDefaultLeftIconOpen As String
-    Private _panelDefaultLeftIconOver As String
-    Private _panelDefaultLeftIconSelect As String
-    Private _panelDefaultLeftIconWidth As String
-    Private _panelDefaultRightIcon As String
-    Private _panelDefaultRightIconClosed As String
-    Private _panelDefaultRightIconOpen As String
-    Private _panelDefaultRightIconOver As String
-    Private _panelDefaultRightIconSelect As String
-    Private _panelDefaultRightIconWidth As String
-    Private _panelDefaultAboveIcon As String
-    Private _panelDefaultAboveIconOver As String
-    Private _panelDefaultAboveIconSelect As String
-    Private _panelDefaultAboveIconHeight As String
-    Private _panelDefaultBelowIcon As String
-    Private _panelDefaultBelowIconOver As String
-    Private _panelDefaultBelowIconSelect As String
-    Private _panelDefaultBelowIconHeight As String
-
     ''' <summary>
     ''' Fills the table once with the fallback text for every panel, group and item setting.
     ''' Hashtable.Add throws ArgumentException on a key that is already present, so this must run
