@@ -68,7 +68,7 @@ Partial Public Class UltimatePanel
         ' trailing slash lets file names be appended directly.
         If _panelScriptPath <> "" And _panelScriptPath <> "" Then
             If _panelScriptPath.StartsWith("~") Then
-                _panelScriptPath = _panelScriptPath.Replace("~", Page.Request.ApplicationPath)
+                _panelScriptPath = _panelScriptPath.Replace("~", Page.Request.ApplicationPath.TrimEnd("/"c))
             End If
             If Not _panelScriptPath.EndsWith("/") Then
                 _panelScriptPath = _panelScriptPath & "/"
@@ -77,7 +77,7 @@ Partial Public Class UltimatePanel
         _panelImagePath = GetStringPanelProperty("ImagePath", ImagePath, panelNode)
         If _panelImagePath <> "" Then
             If _panelImagePath.StartsWith("~") Then
-                _panelImagePath = _panelImagePath.Replace("~", Page.Request.ApplicationPath)
+                _panelImagePath = _panelImagePath.Replace("~", Page.Request.ApplicationPath.TrimEnd("/"c))
             End If
             If Not _panelImagePath.EndsWith("/") Then
                 _panelImagePath = _panelImagePath & "/"
@@ -88,7 +88,7 @@ Partial Public Class UltimatePanel
         _panelCssFile = GetStringPanelProperty("CssFile", CssFile, panelNode)
         If _panelCssFile <> "" Then
             If _panelCssFile.StartsWith("~") Then
-                _panelCssFile = _panelCssFile.Replace("~", Page.Request.ApplicationPath)
+                _panelCssFile = _panelCssFile.Replace("~", Page.Request.ApplicationPath.TrimEnd("/"c))
             End If
         End If
 

@@ -19,7 +19,7 @@ Partial Public Class UltimatePanel
                 ' gives "/app/a.aspx".
                 If (firstPartOfPath.StartsWith("~")) Then
                     'Tilde
-                    itemPath = itemPath.Replace("~", Page.Request.ApplicationPath)
+                    itemPath = itemPath.Replace("~", Page.Request.ApplicationPath.TrimEnd("/"c))
                 Else
                     'relative path
                     If (Not basePath = "") Then

@@ -654,7 +654,7 @@ Partial Public Class UltimatePanel
     End Function
 
     ''' <summary>
-    ''' Appends the IDs of the current page item's ancestors to _navPathAL, nearest first. Each step
+    ''' Fills _navPathAL afresh with the IDs of the current page item's ancestors, nearest first. Each step
     ''' climbs two levels because of the wrapper node, and the walk ends at a node with no parent.
     ''' Ancestors without an ID are skipped. If no Item has the current ID, nothing is added.
     ''' </summary>
@@ -662,6 +662,7 @@ Partial Public Class UltimatePanel
         Dim groupNode As XmlNode
         Dim groupId As String
 
+        _navPathAL.Clear()
         groupNode = panelXml.SelectSingleNode("//Item[@ID=""" + _curPageItemId + """]")
         If Not (groupNode Is Nothing) Then
             Do Until groupNode Is Nothing Or groupNode.ParentNode Is Nothing

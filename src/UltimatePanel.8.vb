@@ -32,7 +32,7 @@ Partial Public Class UltimatePanel : Inherits WebControl : Implements IPostBackE
                 doc.LoadXml(PanelSourceXml)
             Else
                 If PanelSource <> "" Then
-                    Select Case PanelSource.Substring(0, 7).ToLower
+                    Select Case PanelSource.Substring(0, Math.Min(7, PanelSource.Length)).ToLower
                         Case "file://", "http://", "https:/"
                             doc.Load(PanelSource)
                         Case Else
