@@ -11,7 +11,10 @@ Public Class AspNetHost
 
     Public Function Request(ByVal page As String, ByVal query As String, ByVal userAgent As String, ByVal form As String) As String
         Dim writer As New StringWriter
-        HttpRuntime.ProcessRequest(New TestRequest(page, query, writer, userAgent, form))
+        Dim worker As New TestRequest(page, query, writer, userAgent, form)
+        ' ASP.NET may queue the request and answer it later on another thread.
+        HttpRuntime.ProcessRequest(worker)
+        worker.Done.WaitOne(TimeSpan.FromMinutes(2))
         Return writer.ToString
     End Function
 
@@ -26,6 +29,7 @@ End Class
 Friend Class TestRequest
     Inherits SimpleWorkerRequest
 
+    Public ReadOnly Done As New Threading.ManualResetEvent(False)
     Private _userAgent As String
     Private _form As String
 
@@ -53,6 +57,12 @@ Friend Class TestRequest
     Public Overrides Function IsEntireEntityBodyIsPreloaded() As Boolean
         Return _form IsNot Nothing
     End Function
+
+    Public Overrides Sub EndOfRequest()
+        MyBase.EndOfRequest()
+        Done.Set()
+    End Sub
+
 End Class
 
 Public Module Site
@@ -102,7 +112,7 @@ Public Module Site
     ''' <summary>
     ''' Writes the page and returns what ASP.NET answers to a request for it.
     ''' </summary>
-    Public Function Render(ByVal name As String, ByVal body As String, Optional ByVal pageClass As String = Nothing, Optional ByVal query As String = "", Optional ByVal userAgent As String = Chromium, Optional ByVal virtualDir As String = "/") As String
-        Return Host(virtualDir).Request(WritePage(name, body, pageClass), query, userAgent, Nothing)
+    Public Function Render(ByVal name As String, ByVal body As String, Optional ByVal pageClass As String = Nothing, Optional ByVal query As String = "", Optional ByVal userAgent As String = Chromium) As String
+        Return Host("/").Request(WritePage(name, body, pageClass), query, userAgent, Nothing)
     End Function
 End Module
