@@ -76,6 +76,8 @@ Public Module Site
         Dim built As String = AppDomain.CurrentDomain.BaseDirectory
         Dim root As String = Path.Combine(Path.GetTempPath(), "bellevia-site-" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Path.Combine(root, "bin"))
+        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() Directory.Delete(root, True)
+
         Directory.CreateDirectory(Path.Combine(root, "BelleviaPanelBuilder", "Scripts"))
         For Each file As String In Directory.GetFiles(built, "*.dll")
             IO.File.Copy(file, Path.Combine(root, "bin", Path.GetFileName(file)))
