@@ -13,12 +13,12 @@ function BelleviaElement(id) {
     return id ? document.getElementById(id) : null;
 }
 
+// Shows the image with the given path, or hides it when the path is empty.
 function BelleviaSetImage(id, path) {
     var image = BelleviaElement(id);
-    if (image && path) {
-        image.src = path;
-        image.style.visibility = 'visible';
-    }
+    if (!image) return;
+    if (path) image.src = path;
+    image.style.visibility = path ? 'visible' : 'hidden';
 }
 
 function BelleviaPixels(value) {
@@ -240,26 +240,26 @@ function h7cfp8v5(headerId, itemId, itemClass, overClass, leftIconId, leftIcon, 
     };
 }
 
-// Hover on: the over class and the over image and icons.
-function u36r2G4X(itemId) {
+// Sets an item's over class and over images, or its normal ones; an empty over class or path
+// keeps the normal one.
+function BelleviaHover(itemId, over) {
     var item = BelleviaItems[itemId];
     var element = BelleviaElement(itemId);
     if (!item || !element) return;
-    if (item.overClass) element.className = item.overClass;
+    if (item.overClass) element.className = over ? item.overClass : item.itemClass;
     for (var i = 0; i < item.images.length; i++) {
-        BelleviaSetImage(item.images[i][0], item.images[i][2]);
+        if (item.images[i][2]) BelleviaSetImage(item.images[i][0], item.images[i][over ? 2 : 1]);
     }
 }
 
-// Hover off: back to the normal class, image and icons.
+// Hover on.
+function u36r2G4X(itemId) {
+    BelleviaHover(itemId, true);
+}
+
+// Hover off.
 function a5vxi5n2(itemId) {
-    var item = BelleviaItems[itemId];
-    var element = BelleviaElement(itemId);
-    if (!item || !element) return;
-    if (item.itemClass) element.className = item.itemClass;
-    for (var i = 0; i < item.images.length; i++) {
-        if (item.images[i][2]) BelleviaSetImage(item.images[i][0], item.images[i][1]);
-    }
+    BelleviaHover(itemId, false);
 }
 
 // Shows or hides a subgroup and sets its open or closed icons.
@@ -347,7 +347,8 @@ function OajMxac7(panelId) {
 function RYc5pYff(elementId, className, imageId, image) {
     var element = BelleviaElement(elementId);
     if (element && className) element.className = className;
-    BelleviaSetImage(BelleviaArg(imageId), BelleviaArg(image));
+    if (image) BelleviaSetImage(imageId, image);
+
 }
 
 // Alt with a group's or item's hot key acts as a click on it.
