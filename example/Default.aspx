@@ -4,7 +4,7 @@
 <head><title>Bellevia UltimatePanel example</title></head>
 <body>
 <form id="Form1" runat="server">
-  <bv:UltimatePanel id="Panel1" runat="server" PanelSource="menu.xml" ScriptPath="~/Scripts/" CssFile="~/BelleviaPanelStyles.css" PanelWidth="200px" HighlightPath="True">
+  <bv:UltimatePanel id="Panel1" runat="server" PanelSource="menu.xml" ScriptPath="~/Scripts/" CssFile="~/BelleviaPanelStyles.css" PanelWidth="200px">
     <asp:TextBox id="Search" runat="server" Width="150px" />
   </bv:UltimatePanel>
   <p>Clicked: <asp:Label id="Clicked" runat="server" /></p>

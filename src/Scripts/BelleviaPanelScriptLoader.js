@@ -35,11 +35,8 @@ function yyI8VzLq(panelId, autoScrollH, autoScrollV, autoScrollTimeout, smoothIn
         groupSlipIncrement: parseInt(groupSlipIncrement, 10) || 20,
         groupSlipTimeout: parseInt(groupSlipTimeout, 10) || 2,
         multiGroupOpen: BelleviaArg(multiGroupOpen) === 'true',
-        groupSpacing: BelleviaArg(groupSpacing),
         clientPersistence: BelleviaArg(clientPersistence) === 'true',
         layoutId: BelleviaArg(layoutId),
-        groupDrag: BelleviaArg(groupDrag) === 'true',
-        groupHeight: BelleviaArg(groupHeight),
         showHideId: BelleviaArg(showHideId),
         position: BelleviaArg(position),
         showTimeout: parseInt(showTimeout, 10) || 0,
@@ -58,21 +55,18 @@ function yyI8VzLq(panelId, autoScrollH, autoScrollV, autoScrollTimeout, smoothIn
         element.style.zIndex = 1000;
     }
     if (BelleviaArg(autoScrollH) === 'true' || BelleviaArg(autoScrollV) === 'true') {
-        BelleviaAutoScroll(panel, element, autoScrollH === 'true', autoScrollV === 'true',
+        BelleviaAutoScroll(element, autoScrollH === 'true', autoScrollV === 'true',
             parseInt(autoScrollTimeout, 10) || 300, parseInt(smoothIncrement, 10) || 20, parseInt(smoothTimeout, 10) || 2);
     }
     if (panel.autoFillFrame) {
-        var previous = window.onresize;
-        window.onresize = function (e) {
-            if (previous) previous(e);
-            BelleviaFillFrame(panel);
-        };
+        window.addEventListener('resize', function () { BelleviaFillFrame(panel); });
+
         window.setTimeout(function () { BelleviaFillFrame(panel); }, 0);
     }
 }
 
 // The panel follows the page's scroll, moving smoothIncrement pixels every smoothTimeout ms.
-function BelleviaAutoScroll(panel, element, horizontal, vertical, timeout, increment, smoothTimeout) {
+function BelleviaAutoScroll(element, horizontal, vertical, timeout, increment, smoothTimeout) {
     var originLeft = parseInt(element.style.left, 10) || 0;
     var originTop = parseInt(element.style.top, 10) || 0;
     var moving = false;
@@ -130,7 +124,6 @@ function n74P882p(panelId, headerId, groupId, headerClass, headerOpenClass, imag
         imageId: BelleviaArg(imageId), image: BelleviaArg(image), imageOpen: BelleviaArg(imageOpen),
         leftIconId: BelleviaArg(leftIconId), leftIcon: BelleviaArg(leftIcon), leftIconOpen: BelleviaArg(leftIconOpen),
         rightIconId: BelleviaArg(rightIconId), rightIcon: BelleviaArg(rightIcon), rightIconOpen: BelleviaArg(rightIconOpen),
-        groupHeight: BelleviaArg(groupHeight),
         adjustHeight: BelleviaArg(adjustHeightOnItemClick) === 'true',
         hotKey: BelleviaArg(hotKey),
         open: false
