@@ -21,6 +21,11 @@ function BelleviaSetImage(id, path) {
     image.style.visibility = path ? 'visible' : 'hidden';
 }
 
+// The next position from current toward target, at most increment away.
+function BelleviaToward(current, target, increment) {
+    return current < target ? Math.min(current + increment, target) : Math.max(current - increment, target);
+}
+
 function BelleviaPixels(value) {
     return /^\d+$/.test(value) ? value + 'px' : value;
 }
@@ -60,7 +65,6 @@ function yyI8VzLq(panelId, autoScrollH, autoScrollV, autoScrollTimeout, smoothIn
     }
     if (panel.autoFillFrame) {
         window.addEventListener('resize', function () { BelleviaFillFrame(panel); });
-
         window.setTimeout(function () { BelleviaFillFrame(panel); }, 0);
     }
 }
@@ -70,10 +74,6 @@ function BelleviaAutoScroll(element, horizontal, vertical, timeout, increment, s
     var originLeft = parseInt(element.style.left, 10) || 0;
     var originTop = parseInt(element.style.top, 10) || 0;
     var moving = false;
-    function step(current, target) {
-        if (current < target) return Math.min(current + increment, target);
-        return Math.max(current - increment, target);
-    }
     window.setInterval(function () {
         if (moving) return;
         moving = true;
@@ -86,8 +86,8 @@ function BelleviaAutoScroll(element, horizontal, vertical, timeout, increment, s
                 moving = false;
                 return;
             }
-            element.style.left = step(left, targetLeft) + 'px';
-            element.style.top = step(top, targetTop) + 'px';
+            element.style.left = BelleviaToward(left, targetLeft, increment) + 'px';
+            element.style.top = BelleviaToward(top, targetTop, increment) + 'px';
             window.setTimeout(move, smoothTimeout);
         })();
     }, timeout);
@@ -124,6 +124,7 @@ function n74P882p(panelId, headerId, groupId, headerClass, headerOpenClass, imag
         imageId: BelleviaArg(imageId), image: BelleviaArg(image), imageOpen: BelleviaArg(imageOpen),
         leftIconId: BelleviaArg(leftIconId), leftIcon: BelleviaArg(leftIcon), leftIconOpen: BelleviaArg(leftIconOpen),
         rightIconId: BelleviaArg(rightIconId), rightIcon: BelleviaArg(rightIcon), rightIconOpen: BelleviaArg(rightIconOpen),
+        groupHeight: BelleviaArg(groupHeight),
         adjustHeight: BelleviaArg(adjustHeightOnItemClick) === 'true',
         hotKey: BelleviaArg(hotKey),
         open: false
@@ -183,7 +184,7 @@ function BelleviaSlipGroup(panel, group, body, open) {
     }
     var height = body.offsetHeight;
     (function step() {
-        height = open ? Math.min(height + panel.groupSlipIncrement, target) : Math.max(height - panel.groupSlipIncrement, 0);
+        height = BelleviaToward(height, target, panel.groupSlipIncrement);
         body.style.height = height + 'px';
         if (height !== target) {
             group.slipTimer = window.setTimeout(step, panel.groupSlipTimeout);
@@ -216,7 +217,7 @@ function rxCjP936(panelId, headerId) {
 // Registers an item; subgroup headers also carry their subgroup DIV and its icons.
 function h7cfp8v5(headerId, itemId, itemClass, overClass, leftIconId, leftIcon, leftIconOver, rightIconId, rightIcon, rightIconOver, subgroupId, leftIconOpen, leftIconClosed, rightIconOpen, rightIconClosed, hotKey, imageId, image, imageOver, aboveIconId, aboveIcon, aboveIconOver, belowIconId, belowIcon, belowIconOver) {
     BelleviaItems[itemId] = {
-        headerId: headerId, itemId: itemId,
+        headerId: headerId,
         itemClass: BelleviaArg(itemClass), overClass: BelleviaArg(overClass),
         images: [
             [BelleviaArg(leftIconId), BelleviaArg(leftIcon), BelleviaArg(leftIconOver)],
@@ -226,7 +227,6 @@ function h7cfp8v5(headerId, itemId, itemClass, overClass, leftIconId, leftIcon, 
             [BelleviaArg(belowIconId), BelleviaArg(belowIcon), BelleviaArg(belowIconOver)]
         ],
         leftIconId: BelleviaArg(leftIconId), rightIconId: BelleviaArg(rightIconId),
-        subgroupId: BelleviaArg(subgroupId),
         leftIconOpen: BelleviaArg(leftIconOpen), leftIconClosed: BelleviaArg(leftIconClosed),
         rightIconOpen: BelleviaArg(rightIconOpen), rightIconClosed: BelleviaArg(rightIconClosed),
         hotKey: BelleviaArg(hotKey)
@@ -296,8 +296,9 @@ function BelleviaMovePanel(panelId, show) {
     }
     (function step() {
         var left = parseInt(element.style.left, 10) || 0;
-        left = left < target ? Math.min(left + panel.panelSlipIncrement, target) : Math.max(left - panel.panelSlipIncrement, target);
+        left = BelleviaToward(left, target, panel.panelSlipIncrement);
         element.style.left = left + 'px';
+
         if (left !== target) panel.slipTimer = window.setTimeout(step, panel.panelSlipTimeout);
     })();
 }

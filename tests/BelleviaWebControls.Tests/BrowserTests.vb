@@ -71,15 +71,15 @@ out.push(marquee.scrollAmount);
 document.querySelector('#MenuH1 td[onclick]').click();
 out.push(document.getElementById('MenuH1G').style.display, document.getElementById('MenuH1G').style.height !== '');
 setTimeout(function () {
-  out.push(document.getElementById('MenuH1G').style.display, localStorage.getItem('Menu_Layout'));
+  out.push(document.getElementById('MenuH1G').style.display, document.getElementById('MenuH1G').style.height, localStorage.getItem('Menu_Layout'));
   localStorage.setItem('Menu_Layout', 'MenuH1=1,MenuH2=1');
   Z2jmx2m7('Menu');
   out.push(document.getElementById('MenuH1G').style.display, document.getElementById('MenuH2G').style.display);
   document.getElementById('result').textContent = out.join(' ');
 }, 1000);"
-        Dim settings As String = "PanelSource=""menu.xml"" ScriptPath=""BelleviaPanelBuilder/Scripts/"" ShowHide=""True"" ShowHideOnClick=""True"" GroupSlip=""True"" GroupDrag=""True"" ClientPersistence=""True"" PanelOverlay=""True"""
+        Dim settings As String = "PanelSource=""menu.xml"" ScriptPath=""BelleviaPanelBuilder/Scripts/"" ShowHide=""True"" ShowHideOnClick=""True"" GroupSlip=""True"" GroupDrag=""True"" ClientPersistence=""True"" PanelOverlay=""True"" GroupHeight=""60px"""
         Dim result As String = RunInChromium("BrowserExplorer", "<bv:UltimatePanel id=""Menu"" runat=""server"" " & settings & " />", script, Site.InternetExplorer6)
-        Assert.Equal("1000 true 0 MenuH2,MenuH2G,-,MenuH1,MenuH1G 0 block true none MenuH1=0,MenuH2=0 block block", result)
+        Assert.Equal("1000 true 0 MenuH2,MenuH2G,-,MenuH1,MenuH1G 0 block true none 60px MenuH1=0,MenuH2=0 block block", result)
     End Sub
 
 
