@@ -84,6 +84,8 @@ Public Module Site
         Next
         IO.File.Copy(Path.Combine(built, "Scripts", "BelleviaPanelScriptLoader.js"), Path.Combine(root, "BelleviaPanelBuilder", "Scripts", "BelleviaPanelScriptLoader.js"))
         IO.File.Copy(Path.Combine(built, "BelleviaPanelStyles.css"), Path.Combine(root, "BelleviaPanelBuilder", "BelleviaPanelStyles.css"))
+        ' Without this, Mono compiles every page of the folder at once, while other tests still write theirs.
+        IO.File.WriteAllText(Path.Combine(root, "web.config"), "<configuration><system.web><compilation batch=""false"" /></system.web></configuration>")
         For Each file As String In Directory.GetFiles(Path.Combine(built, "Data"))
             IO.File.Copy(file, Path.Combine(root, Path.GetFileName(file)))
         Next
