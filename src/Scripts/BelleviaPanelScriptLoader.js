@@ -1,9 +1,10 @@
 // Client script of Bellevia UltimatePanel: the functions that the server's markup calls.
 // The server drops trailing empty arguments, so every argument may be missing.
 
-var BelleviaPanels = {};
-var BelleviaGroups = {};
-var BelleviaItems = {};
+// Each panel on a page loads this file again; what earlier panels registered stays.
+var BelleviaPanels = window.BelleviaPanels || {};
+var BelleviaGroups = window.BelleviaGroups || {};
+var BelleviaItems = window.BelleviaItems || {};
 
 function BelleviaArg(value) {
     return value === undefined || value === null ? '' : String(value);
@@ -271,15 +272,18 @@ function CoXZkop3(itemId) {
     }
 }
 
-// Show/hide: the panel's left position when shown or hidden, at its window edge.
+// Show/hide: the panel's left position when shown or hidden, at its window edge. What the panel
+// draws (its table of groups and tab) may be wider than its DIV: hidden leaves only the tab in
+// view, shown puts all of it inside the window.
 function BelleviaEdges(panel, element) {
+    var left = parseInt(element.style.left, 10) || 0;
+    var drawn = (element.getElementsByTagName('table')[0] || element).getBoundingClientRect();
     var tab = BelleviaElement(panel.showHideId);
-    var tabWidth = tab ? tab.offsetWidth : 0;
-    var normalLeft = element.getBoundingClientRect().left - (parseInt(element.style.left, 10) || 0);
+    var tabBox = tab ? tab.getBoundingClientRect() : { left: drawn.right, right: drawn.left };
     if (panel.position === 'r') {
-        return { shown: window.innerWidth - element.offsetWidth - normalLeft, hidden: window.innerWidth - tabWidth - normalLeft };
+        return { shown: left + window.innerWidth - drawn.right, hidden: left + window.innerWidth - tabBox.right };
     }
-    return { shown: -normalLeft, hidden: tabWidth - element.offsetWidth - normalLeft };
+    return { shown: left - drawn.left, hidden: left - tabBox.left };
 }
 
 function BelleviaMovePanel(panelId, show) {
@@ -345,15 +349,18 @@ function RYc5pYff(elementId, className, imageId, image) {
 
 }
 
-// Alt with a group's or item's hot key acts as a click on it.
+// Alt with a group's or item's hot key acts as a click on it; a group header with GroupDrag
+// carries its click on a cell inside it.
 function v47s344Y(e) {
     e = e || window.event;
     if (!e || !e.altKey) return;
     var key = (e.key && e.key.length === 1 ? e.key : String.fromCharCode(e.keyCode)).toLowerCase();
-    var id;
+    var id, header;
     for (id in BelleviaGroups) {
-        if (BelleviaGroups[id].hotKey.toLowerCase() === key && BelleviaElement(id)) {
-            BelleviaElement(id).click();
+        header = BelleviaElement(id);
+        if (BelleviaGroups[id].hotKey.toLowerCase() === key && header) {
+            header = header.getAttribute('onclick') ? header : header.querySelector('[onclick]');
+            if (header) header.click();
             return false;
         }
     }

@@ -56,9 +56,11 @@ document.getElementById('result').textContent = out.join(' ');"
 var out = [];
 function rect(id) { return document.getElementById(id).getBoundingClientRect(); }
 function mouse(id, type, y) { document.getElementById(id).dispatchEvent(new MouseEvent(type, { bubbles: true, clientY: y })); }
-out.push(document.getElementById('Menu').style.zIndex, Math.round(rect('Menu').right) === Math.round(rect('MenuSH').width));
+var w = window.innerWidth;
+out.push(document.getElementById('Menu').style.zIndex, Math.round(rect('MenuSH').left) === 0 && rect('MenuD').right <= 0, Math.round(rect('RightSH').right) === w && Math.round(rect('RightD').left) >= w);
 document.getElementById('MenuSH').click();
-out.push(Math.round(rect('Menu').left));
+document.getElementById('RightSH').click();
+out.push(Math.round(document.querySelector('#Menu table').getBoundingClientRect().left), Math.round(w - document.querySelector('#Right table').getBoundingClientRect().right));
 mouse('MenuH2', 'mousedown', rect('MenuH2').top + 2);
 mouse('MenuH2', 'mousemove', rect('MenuH1').top + 1);
 mouse('MenuH2', 'mouseup', rect('MenuH1').top + 1);
@@ -68,7 +70,7 @@ out.push(order.join(','));
 var marquee = document.getElementById('Marquee_MenuH2G');
 marquee.dispatchEvent(new MouseEvent('mouseover'));
 out.push(marquee.scrollAmount);
-document.querySelector('#MenuH1 td[onclick]').click();
+document.dispatchEvent(new KeyboardEvent('keydown', { key: 'p', altKey: true }));
 out.push(document.getElementById('MenuH1G').style.display, document.getElementById('MenuH1G').style.height !== '');
 setTimeout(function () {
   out.push(document.getElementById('MenuH1G').style.display, document.getElementById('MenuH1G').style.height, localStorage.getItem('Menu_Layout'));
@@ -78,8 +80,8 @@ setTimeout(function () {
   document.getElementById('result').textContent = out.join(' ');
 }, 1000);"
         Dim settings As String = "PanelSource=""menu.xml"" ScriptPath=""BelleviaPanelBuilder/Scripts/"" ShowHide=""True"" ShowHideOnClick=""True"" GroupSlip=""True"" GroupDrag=""True"" ClientPersistence=""True"" PanelOverlay=""True"" GroupHeight=""60px"""
-        Dim result As String = RunInChromium("BrowserExplorer", "<bv:UltimatePanel id=""Menu"" runat=""server"" " & settings & " />", script, Site.InternetExplorer6)
-        Assert.Equal("1000 true 0 MenuH2,MenuH2G,-,MenuH1,MenuH1G 0 block true none 60px MenuH1=0,MenuH2=0 block block", result)
+        Dim result As String = RunInChromium("BrowserExplorer", "<bv:UltimatePanel id=""Menu"" runat=""server"" " & settings & " /><bv:UltimatePanel id=""Right"" runat=""server"" PanelSource=""effects.xml"" ScriptPath=""BelleviaPanelBuilder/Scripts/"" ShowHide=""True"" ShowHideOnClick=""True"" ShowHidePosition=""Right"" />", script, Site.InternetExplorer6)
+        Assert.Equal("1000 true true 0 0 MenuH2,MenuH2G,-,MenuH1,MenuH1G 0 block true none 60px MenuH1=0,MenuH2=0 block block", result)
     End Sub
 
 
