@@ -274,16 +274,16 @@ function CoXZkop3(itemId) {
 
 // Show/hide: the panel's left position when shown or hidden, at its window edge. What the panel
 // draws (its table of groups and tab) may be wider than its DIV: hidden leaves only the tab in
-// view, shown puts all of it inside the window.
+// view, shown puts all of it inside the window. The server writes both whenever it sends the
+// tab's id (show/hide is never on with AutoFillFrame).
 function BelleviaEdges(panel, element) {
     var left = parseInt(element.style.left, 10) || 0;
-    var drawn = (element.getElementsByTagName('table')[0] || element).getBoundingClientRect();
-    var tab = BelleviaElement(panel.showHideId);
-    var tabBox = tab ? tab.getBoundingClientRect() : { left: drawn.right, right: drawn.left };
+    var drawn = element.getElementsByTagName('table')[0].getBoundingClientRect();
+    var tab = BelleviaElement(panel.showHideId).getBoundingClientRect();
     if (panel.position === 'r') {
-        return { shown: left + window.innerWidth - drawn.right, hidden: left + window.innerWidth - tabBox.right };
+        return { shown: left + window.innerWidth - drawn.right, hidden: left + window.innerWidth - tab.right };
     }
-    return { shown: left - drawn.left, hidden: left - tabBox.left };
+    return { shown: left - drawn.left, hidden: left - tab.left };
 }
 
 function BelleviaMovePanel(panelId, show) {
