@@ -281,7 +281,7 @@ function BelleviaEdges(panel, element) {
     var drawn = element.getElementsByTagName('table')[0].getBoundingClientRect();
     var tab = BelleviaElement(panel.showHideId).getBoundingClientRect();
     if (panel.position === 'r') {
-        return { shown: left + window.innerWidth - drawn.right, hidden: left + window.innerWidth - tab.right };
+        return { shown: left + document.documentElement.clientWidth - drawn.right, hidden: left + document.documentElement.clientWidth - tab.right };
     }
     return { shown: left - drawn.left, hidden: left - tab.left };
 }

@@ -56,7 +56,7 @@ document.getElementById('result').textContent = out.join(' ');"
 var out = [];
 function rect(id) { return document.getElementById(id).getBoundingClientRect(); }
 function mouse(id, type, y) { document.getElementById(id).dispatchEvent(new MouseEvent(type, { bubbles: true, clientY: y })); }
-var w = window.innerWidth;
+var w = document.documentElement.clientWidth;
 out.push(document.getElementById('Menu').style.zIndex, Math.round(rect('MenuSH').left) === 0 && rect('MenuD').right <= 0, Math.round(rect('RightSH').right) === w && Math.round(rect('RightD').left) >= w);
 document.getElementById('MenuSH').click();
 document.getElementById('RightSH').click();
@@ -80,7 +80,7 @@ setTimeout(function () {
   document.getElementById('result').textContent = out.join(' ');
 }, 1000);"
         Dim settings As String = "PanelSource=""menu.xml"" ScriptPath=""BelleviaPanelBuilder/Scripts/"" ShowHide=""True"" ShowHideOnClick=""True"" GroupSlip=""True"" GroupDrag=""True"" ClientPersistence=""True"" PanelOverlay=""True"" GroupHeight=""60px"""
-        Dim result As String = RunInChromium("BrowserExplorer", "<bv:UltimatePanel id=""Menu"" runat=""server"" " & settings & " /><bv:UltimatePanel id=""Right"" runat=""server"" PanelSource=""effects.xml"" ScriptPath=""BelleviaPanelBuilder/Scripts/"" ShowHide=""True"" ShowHideOnClick=""True"" ShowHidePosition=""Right"" />", script, Site.InternetExplorer6)
+        Dim result As String = RunInChromium("BrowserExplorer", "<bv:UltimatePanel id=""Menu"" runat=""server"" " & settings & " /><bv:UltimatePanel id=""Right"" runat=""server"" PanelSource=""effects.xml"" ScriptPath=""BelleviaPanelBuilder/Scripts/"" ShowHide=""True"" ShowHideOnClick=""True"" ShowHidePosition=""Right"" /><div style=""height:2000px""></div>", script, Site.InternetExplorer6)
         Assert.Equal("1000 true true 0 0 MenuH2,MenuH2G,-,MenuH1,MenuH1G 0 block true none 60px MenuH1=0,MenuH2=0 block block", result)
     End Sub
 
