@@ -376,6 +376,7 @@ Partial Public Class UltimatePanel
                         ' the root of the xml file has no children
                         ErrorOut = True
                     End If
+                    If ErrorOut And ErrorMessage = "" Then ErrorMessage = "Panel source XML is empty."
 
                     If Not ErrorOut Then
 

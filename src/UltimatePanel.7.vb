@@ -604,6 +604,7 @@ Partial Public Class UltimatePanel
                         ' An item's children sit under one wrapper node. The recursion therefore
                         ' passes FirstChild, whose own children are the nested items.
                         FindCurrentPageItemId(itemNode.FirstChild)
+                        If _curPageItemId <> "" Then Exit For
                     End If
                 End If
             Next

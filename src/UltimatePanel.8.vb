@@ -191,9 +191,10 @@ Public Class UltimatePanelDesigner
             End If
             PropPanelSource = PropPanelSource.Replace("file:///", "")
             PropPanelSource = PropPanelSource.Replace("file://", "")
-            ' A backslash marks an absolute path, which is left as is. Relative paths are
-            ' resolved against the project or the active document.
-            If PropPanelSource <> "" AndAlso PropPanelSource.IndexOf("\") < 0 Then
+            ' A backslash, or a colon after a drive letter or a URL scheme, marks an absolute
+            ' path, which is left as is. Relative paths are resolved against the project or the
+            ' active document.
+            If PropPanelSource <> "" AndAlso PropPanelSource.IndexOf("\") < 0 AndAlso PropPanelSource.IndexOf(":") < 0 Then
                 Dim InitChar As String = PropPanelSource.Substring(0, 1)
                 If InitChar = "/" Then
                     ' The path is left unresolved after the warning.
@@ -237,8 +238,9 @@ Public Class UltimatePanelDesigner
             frmPanelBuilder.ShowDialog()
             Dim props As PropertyDescriptorCollection = TypeDescriptor.GetProperties(oPanel)
             Dim p As PropertyDescriptor
-            ' If the file chosen in the builder does not exist, PanelSource is cleared.
-            If File.Exists(frmPanelBuilder.txtPanelFile.Text) Then
+            ' If the file chosen in the builder does not exist, PanelSource is cleared. A URL
+            ' cannot be checked here and is kept.
+            If File.Exists(frmPanelBuilder.txtPanelFile.Text) Or frmPanelBuilder.txtPanelFile.Text.IndexOf("://") > -1 Then
                 If PropPanelSource <> frmPanelBuilder.txtPanelFile.Text And frmPanelBuilder.txtPanelFile.Text <> "" Then
                     PropPanelSource = frmPanelBuilder.txtPanelFile.Text
                 Else
@@ -265,6 +267,8 @@ Public Class UltimatePanelDesigner
             End If
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Bellevia PanelBuilder")
+        Finally
+            frmPanelBuilder.Dispose()
         End Try
     End Sub
 
@@ -288,21 +292,19 @@ Public Class UltimatePanelDesigner
     End Function
 
     ''' <summary>
-    ''' Returns the first project whose parent folder's parent appears in the active document's
-    ''' path. If none matches, the last project in the solution is returned.
+    ''' Returns the first project whose own folder holds the active document. If none matches,
+    ''' the last project in the solution is returned.
     ''' </summary>
     Private Function GetProjectFullName(ByVal DTE As EnvDTE.DTE) As String
         Dim ActiveDocPath As String = DTE.ActiveDocument.Path
         Dim proj As EnvDTE.Project
         Dim ProjectFullName As String
         Dim FirstSlashPos As Integer
-        Dim SecondSlashPos As Integer
         Dim root As String
         For Each proj In DTE.Solution.Projects
             ProjectFullName = proj.FullName
             FirstSlashPos = ProjectFullName.LastIndexOf("\")
-            SecondSlashPos = ProjectFullName.LastIndexOf("\", CInt(FirstSlashPos) - 1)
-            root = ProjectFullName.Substring(0, SecondSlashPos)
+            root = ProjectFullName.Substring(0, FirstSlashPos + 1)
             If ActiveDocPath.IndexOf(root) > -1 Then
                 Exit For
             End If

@@ -223,8 +223,8 @@ Partial Public Class UltimatePanel : Inherits WebControl : Implements IPostBackE
             mySB.Append("<Panel ")
             For Each certainColumn In tblPanel.Columns
                 ' Null and empty values are left out. ID and xmltag are excluded, so every other
-                ' panel column becomes an attribute with its value written as-is between double
-                ' quotes.
+                ' panel column becomes an attribute with its value, escaped for XML, between
+                ' double quotes.
                 If Convert.IsDBNull(certainRow.Item(certainColumn)) Then
                     columnNull = ""
                 Else
@@ -237,7 +237,7 @@ Partial Public Class UltimatePanel : Inherits WebControl : Implements IPostBackE
                 End If
 
                 If columnNull <> "" Then
-                    mySB.Append(columnHeader & "=""" & columnNull & """ ")
+                    mySB.Append(columnHeader & "=""" & System.Security.SecurityElement.Escape(columnNull) & """ ")
                 End If
             Next
             mySB.Append(">" & Environment.NewLine)
@@ -301,7 +301,7 @@ Partial Public Class UltimatePanel : Inherits WebControl : Implements IPostBackE
                         End If
 
                         If columnNull <> "" Then
-                            sbPanel.Append(colName & "=""" & columnNull & """ ")
+                            sbPanel.Append(colName & "=""" & System.Security.SecurityElement.Escape(columnNull) & """ ")
                         End If
                     Next
 
@@ -330,7 +330,7 @@ Partial Public Class UltimatePanel : Inherits WebControl : Implements IPostBackE
                     End If
 
                     If columnNull <> "" Then
-                        sbPanel.Append(colName & "=""" & columnNull & """ ")
+                        sbPanel.Append(colName & "=""" & System.Security.SecurityElement.Escape(columnNull) & """ ")
                     End If
                 Next
 
@@ -382,7 +382,7 @@ Partial Public Class UltimatePanel : Inherits WebControl : Implements IPostBackE
                                     End If
 
                                     If columnNull <> "" Then
-                                        sbPanel.Append(colName & "=""" & columnNull & """ ")
+                                        sbPanel.Append(colName & "=""" & System.Security.SecurityElement.Escape(columnNull) & """ ")
                                     End If
                                 Next
                             End If

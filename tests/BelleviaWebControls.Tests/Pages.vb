@@ -39,14 +39,17 @@ Public Class DataSetPage
         group.Columns.Add("ID")
         group.Columns.Add("PanelID")
         group.Columns.Add("Display")
-        group.Rows.Add("grp", "1", "InitiallyClosed")
+        group.Columns.Add("HtmlContent")
+        group.Rows.Add("grp", "1", "InitiallyClosed", Nothing)
+        group.Rows.Add("note", "1", Nothing, "<b>Open</b> daily")
         Dim item As DataTable = data.Tables.Add("BelleviaPanelItem")
         For Each column As String In New String() {"ID", "PanelID", "GroupID", "ParentItemID", "SortOrder", "Caption", "URL"}
             item.Columns.Add(column)
         Next
         item.Rows.Add("top", "1", "grp", "PanelRoot", "1", "Catalog", Nothing)
         item.Rows.Add("books", "1", Nothing, "top", "1", "Books", "books.aspx")
-        item.Rows.Add("music", "1", Nothing, "top", "2", "Music", "music.aspx")
+        item.Rows.Add("music", "1", Nothing, "top", "2", "Music & Film", "music.aspx")
+        item.Rows.Add("news", "1", "note", "PanelRoot", "2", "News", Nothing)
         Menu.DataSource = data
         MyBase.OnLoad(e)
     End Sub

@@ -53,7 +53,8 @@ Public Class RenderTests
     Public Sub PanelFromDataSet()
         Dim html As String = Site.Render("FromDataSet", Panel(""), "DataSetPage")
         Assert.Contains("<TD nowrap>Catalog</TD>", html)
-        Assert.True(html.IndexOf("<TD nowrap>Books</TD>") < html.IndexOf("<TD nowrap>Music</TD>"))
+        Assert.True(html.IndexOf("<TD nowrap>Books</TD>") < html.IndexOf("<TD nowrap>Music & Film</TD>"))
+        Assert.Contains("<b>Open</b> daily", html)
         ' The group row's Display reaches the header, and the panel row's GroupSpacing the page.
         Assert.Contains("n74P882p('Menu','MenuH1','MenuH1G','BelleviaGroupHeader','BelleviaGroupHeaderOpen');", html)
         Assert.Contains("'MenuD', '','','','','true','4');", html)
@@ -63,7 +64,7 @@ Public Class RenderTests
     Public Sub NoticeInPlaceOfPanel()
         Dim cases As New Dictionary(Of String, String) From {
             {"PanelSource=""nothere.xml""", "Panel source XML cannot be loaded."},
-            {"PanelSource=""empty.xml""", ""},
+            {"PanelSource=""empty.xml""", "Panel source XML is empty."},
             {"PanelSource=""menu.xml"" ScriptPath=""~/noscripts/""", "Panel script files not found."},
             {"PanelSource=""menu.xml"" CssFile=""~/none.css""", "Panel css file not found."}}
         Dim i As Integer
@@ -162,15 +163,19 @@ Public Class RenderTests
 
     <Fact>
     Public Sub TildeAtApplicationRootAndBelowIt()
-        Dim markup As String = Panel("PanelSource=""menu.xml"" ScriptPath=""~/BelleviaPanelBuilder/Scripts"" CssFile=""~/BelleviaPanelBuilder/BelleviaPanelStyles.css""")
+        Dim markup As String = Panel("PanelSource=""menu.xml"" ScriptPath=""~/BelleviaPanelBuilder/Scripts"" CssFile=""~/BelleviaPanelBuilder/BelleviaPanelStyles.css"" EmbedCssFile=""False"" ImagePath=""~/""")
         Dim page As String = Site.WritePage("Tilde", markup)
         Dim root As String = Site.Host("/").Request(page, "", Site.Chromium, Nothing)
         Assert.Contains("SRC=""/BelleviaPanelBuilder/Scripts/BelleviaPanelScriptLoader.js""", root)
         Assert.Contains("document.location.href='/sprockets.aspx';", root)
+        Assert.Contains("document.createStyleSheet(""/BelleviaPanelBuilder/BelleviaPanelStyles.css"");", root)
+        Assert.Contains("src='/minus.gif'", root)
         Dim below As String = Site.Host("/app").Request(page, "", Site.Chromium, Nothing)
 
         Assert.Contains("SRC=""/app/BelleviaPanelBuilder/Scripts/BelleviaPanelScriptLoader.js""", below)
         Assert.Contains("document.location.href='/app/sprockets.aspx';", below)
+        Assert.Contains("document.createStyleSheet(""/app/BelleviaPanelBuilder/BelleviaPanelStyles.css"");", below)
+        Assert.Contains("src='/app/minus.gif'", below)
     End Sub
 
     <Fact>
