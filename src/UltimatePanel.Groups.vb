@@ -21,13 +21,13 @@ Partial Public Class UltimatePanel
         Dim groupNodes As XmlNodeList
 
         groupNodes = panelNode.ChildNodes
-        Dim gropuNodeCount As Integer = groupNodes.Count
+        Dim groupNodeCount As Integer = groupNodes.Count
         Dim i As Integer
         Dim groupNode As XmlNode
         Dim groupHeaderId As String
         Dim curItemPath As Boolean = False
 
-        For i = 0 To gropuNodeCount - 1
+        For i = 0 To groupNodeCount - 1
             groupNode = groupNodes(i)
             ' IDs come from the node's position, counted before the Visible check, so hiding a
             ' group does not renumber the ones after it. For panel "P1", the third group gets
@@ -48,7 +48,7 @@ Partial Public Class UltimatePanel
                 Dim cursorStyle As String = ""
                 Dim cursorMouseDown As String = ""
                 Dim itemOnClick As String = ""
-                Dim itemHref As String = ""
+                Dim onClickEvent As String = ""
                 Dim itemState As String = ""
 
                 Dim displayType As String
@@ -117,14 +117,14 @@ Partial Public Class UltimatePanel
                     Else
                         itemOnClick = " onclick=""rxCjP936('" & panelId & "','" & groupHeaderId & "');"""
 
-                        itemHref = GetItemOnClick(groupNode, groupHeaderId)
-                        If itemHref <> "" Then
+                        onClickEvent = GetItemOnClick(groupNode, groupHeaderId)
+                        If onClickEvent <> "" Then
                             ' Expects GetItemOnClick to return text whose first ten characters
                             ' are dropped here. The closing quote of itemOnClick is also cut,
                             ' so the rest of the returned call and the panel's own call share
                             ' one onclick attribute.
-                            itemHref = itemHref.Substring(10)
-                            itemOnClick = itemOnClick.Substring(0, itemOnClick.Length - 1) & itemHref & """"
+                            onClickEvent = onClickEvent.Substring(10)
+                            itemOnClick = itemOnClick.Substring(0, itemOnClick.Length - 1) & onClickEvent & """"
                         End If
                     End If
 
@@ -288,7 +288,7 @@ Partial Public Class UltimatePanel
 
                 ' The last-group test uses the node position. When the final node is hidden, a
                 ' spacer is still written after the last group that was shown.
-                If _panelGroupSpacing <> "0" And i <> gropuNodeCount - 1 Then
+                If _panelGroupSpacing <> "0" And i <> groupNodeCount - 1 Then
                     outStr.Append(("<DIV style='position:relative;left:0px;top:0px;overflow:hidden;height:" & _panelGroupSpacing & "'></DIV>" & Environment.NewLine))
                 End If
             End If

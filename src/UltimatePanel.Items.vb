@@ -350,8 +350,8 @@ Partial Public Class UltimatePanel
     Private Sub CreateServerControl(ByVal output As HtmlTextWriter, ByVal itemNode As System.Xml.XmlNode)
         Dim serverControlID As String = Me.GetItemProperty("ServerControlID", itemNode)
         Dim i As Integer
-        Dim m As Integer = Me.Controls.Count
-        For i = 0 To m - 1
+        Dim controlCount As Integer = Me.Controls.Count
+        For i = 0 To controlCount - 1
             If (Me.Controls(i).ID = serverControlID) Then
                 output.Write(outStr.ToString)
                 Me.Controls(i).RenderControl(output)
@@ -367,8 +367,8 @@ Partial Public Class UltimatePanel
     )
 
         Dim imageId As String
-        Dim imageMouseDownPathIcon As String
-        Dim imageMouseOverPathIcon As String
+        Dim imagePath As String
+        Dim imageOverPath As String
         Dim itemWidth As String
         Dim itemHeight As String
         Dim itemType As String
@@ -381,20 +381,20 @@ Partial Public Class UltimatePanel
         Dim itemOver_TABLE As String
         Dim itemNowrap As String
         Dim itemOverCssClass As String = ""
-        Dim eventOverOutOver As String
-        Dim eventOverOutOut As String
-        Dim hoverClientCall As String
+        Dim onMouseOver As String
+        Dim onMouseOut As String
+        Dim itemToolTip As String
         Dim style As String
         Dim leftIconWidth As String
-        Dim leftIconOpenPath As String
+        Dim leftIconPath As String
         Dim leftIconOverPath As String
         Dim leftIconId As String
         Dim rightIconWidth As String
-        Dim rightIconOpenPath As String
+        Dim rightIconPath As String
         Dim rightIconOverPath As String
         Dim rightIconId As String
-        Dim itemStatusOut As String
-        Dim itemStatusOff As String
+        Dim onmouseoverVal As String
+        Dim onmouseoutVal As String
         Dim itemStatus As String
         Dim itemHotKey As String
         Dim itemOnClickStr As String
@@ -461,7 +461,7 @@ Partial Public Class UltimatePanel
             End If
 
             If (itemType = "Image") Then
-                Me.GetItemImageProperties(itemNode, itemId, itemSelect, imageId, imageMouseDownPathIcon, imageMouseOverPathIcon)
+                Me.GetItemImageProperties(itemNode, itemId, itemSelect, imageId, imagePath, imageOverPath)
             Else
                 imageId = ""
             End If
@@ -483,8 +483,8 @@ Partial Public Class UltimatePanel
             End If
 
             ' Side icons take a width, while above and below icons take a height.
-            Me.GetItemIconProperties(groupNode, itemNode, itemId, "LeftIcon", itemSelect, leftIconId, leftIconOpenPath, leftIconOverPath, "Width", leftIconWidth)
-            Me.GetItemIconProperties(groupNode, itemNode, itemId, "RightIcon", itemSelect, rightIconId, rightIconOpenPath, rightIconOverPath, "Width", rightIconWidth)
+            Me.GetItemIconProperties(groupNode, itemNode, itemId, "LeftIcon", itemSelect, leftIconId, leftIconPath, leftIconOverPath, "Width", leftIconWidth)
+            Me.GetItemIconProperties(groupNode, itemNode, itemId, "RightIcon", itemSelect, rightIconId, rightIconPath, rightIconOverPath, "Width", rightIconWidth)
             Me.GetItemIconProperties(groupNode, itemNode, itemId, "AboveIcon", itemSelect, topIconId, topIconPath, topIconOverPath, "Height", topIconHeight)
             Me.GetItemIconProperties(groupNode, itemNode, itemId, "BelowIcon", itemSelect, bottomIconId, bottomIconPath, bottomIconOverPath, "Height", bottomIconHeight)
 
@@ -492,11 +492,11 @@ Partial Public Class UltimatePanel
             If (itemStatus <> "") Then
                 ' Under BrowserNS the status handlers also return true.
                 If (BrowserNS) Then
-                    itemStatusOut = "window.status='" & itemStatus & "';return true;"
-                    itemStatusOff = "window.status='';return true;"
+                    onmouseoverVal = "window.status='" & itemStatus & "';return true;"
+                    onmouseoutVal = "window.status='';return true;"
                 Else
-                    itemStatusOut = "window.status='" & itemStatus & "';"
-                    itemStatusOff = "window.status='';"
+                    onmouseoverVal = "window.status='" & itemStatus & "';"
+                    onmouseoutVal = "window.status='';"
                 End If
             End If
 
@@ -517,13 +517,13 @@ Partial Public Class UltimatePanel
                     "h7cfp8v5('" & _
                     _curGroupHeaderId & "','" & _
                     itemId & "','" & _
-                    itemCssClass & "','" & itemOverCssClass & "','" & leftIconId & "','" & leftIconOpenPath & "','" & leftIconOverPath & "','" & rightIconId & "','" & rightIconOpenPath & "','" & rightIconOverPath & _
-                    "','','','','','','" & itemHotKey & "','" & imageId & "','" & imageMouseDownPathIcon & "','" & imageMouseOverPathIcon & "','" & topIconId & "','" & topIconPath & "','" & topIconOverPath & "','" & bottomIconId & "','" & bottomIconPath & "','" & bottomIconOverPath & "');")
+                    itemCssClass & "','" & itemOverCssClass & "','" & leftIconId & "','" & leftIconPath & "','" & leftIconOverPath & "','" & rightIconId & "','" & rightIconPath & "','" & rightIconOverPath & _
+                    "','','','','','','" & itemHotKey & "','" & imageId & "','" & imagePath & "','" & imageOverPath & "','" & topIconId & "','" & topIconPath & "','" & topIconOverPath & "','" & bottomIconId & "','" & bottomIconPath & "','" & bottomIconOverPath & "');")
 
-                eventOverOutOver = " onmouseover=""u36r2G4X('" & itemId & "');" & itemStatusOut & """"
-                eventOverOutOut = " onmouseout=""a5vxi5n2('" & itemId & "');" & itemStatusOff & """"
+                onMouseOver = " onmouseover=""u36r2G4X('" & itemId & "');" & onmouseoverVal & """"
+                onMouseOut = " onmouseout=""a5vxi5n2('" & itemId & "');" & onmouseoutVal & """"
 
-                itemAttributes = " id=" & itemId & eventOverOutOver & eventOverOutOut & itemOnClickStr
+                itemAttributes = " id=" & itemId & onMouseOver & onMouseOut & itemOnClickStr
 
             End If
 
@@ -558,19 +558,19 @@ Partial Public Class UltimatePanel
                 Me.outStr.Append("</TR>" & System.Environment.NewLine)
             End If
 
-            hoverClientCall = Me.GetItemProperty("ItemToolTip", itemNode)
-            If (hoverClientCall <> "") Then
-                hoverClientCall = " title='" & hoverClientCall & "'"
+            itemToolTip = Me.GetItemProperty("ItemToolTip", itemNode)
+            If (itemToolTip <> "") Then
+                itemToolTip = " title='" & itemToolTip & "'"
             End If
 
-            Me.outStr.Append("<TR " & itemAlign_TR & hoverClientCall & ">" & System.Environment.NewLine)
+            Me.outStr.Append("<TR " & itemAlign_TR & itemToolTip & ">" & System.Environment.NewLine)
 
-            ' draggable is "", so item rows never get the right-icon toggle. The mouse-down image
-            ' path fills the imagePath slot, so it shows unless empty.
+            ' draggable is "", so item rows never get the right-icon toggle. The normal image path
+            ' fills the imagePath slot, so it shows unless empty.
             CreateItemCells( _
             itemNode, itemId, itemType, _
-            itemWidth, itemHeight, itemNowrap, imageId, imageMouseDownPathIcon, imageMouseOverPathIcon, _
-            leftIconId, leftIconOpenPath, leftIconOverPath, leftIconWidth, rightIconId, rightIconOpenPath, rightIconOverPath, rightIconWidth, "", "", itemAttributes)
+            itemWidth, itemHeight, itemNowrap, imageId, imagePath, imageOverPath, _
+            leftIconId, leftIconPath, leftIconOverPath, leftIconWidth, rightIconId, rightIconPath, rightIconOverPath, rightIconWidth, "", "", itemAttributes)
             Me.outStr.Append("</TR>" & System.Environment.NewLine)
 
             If (bottomIconId <> "") Then

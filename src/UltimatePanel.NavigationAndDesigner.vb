@@ -212,27 +212,27 @@ Public Class UltimatePanelDesigner
                     PropPanelSource = DTE.ActiveDocument.Path & PropPanelSource
                 End If
             End If
-            Dim QueryCurrentPageCss As String
+            Dim BuilderQuery As String
             ' The CSS file is only passed for the default per-page panel file. Otherwise the
             ' builder receives the literal "null".
             If oPanel.PanelSource = "" Or oPanel.PanelSource = DefaultCurrentPanelFile & ".xml" Then
-                QueryCurrentPageCss = "?cssFile=" & GetCurrentAbsPath(DTE) & DefaultCurrentPanelFile & ".css"
+                BuilderQuery = "?cssFile=" & GetCurrentAbsPath(DTE) & DefaultCurrentPanelFile & ".css"
             Else
-                QueryCurrentPageCss = "?cssFile=null"
+                BuilderQuery = "?cssFile=null"
             End If
             If PropPanelSource <> "" Then
-                QueryCurrentPageCss &= "&panelFile=" & PropPanelSource
+                BuilderQuery &= "&panelFile=" & PropPanelSource
             End If
             If PropConnStr <> "" Then
-                QueryCurrentPageCss &= "&dbConnStr=" & PropConnStr
+                BuilderQuery &= "&dbConnStr=" & PropConnStr
             End If
             If PropPanelID <> "" Then
-                QueryCurrentPageCss &= "&dbPanelID=" & PropPanelID
+                BuilderQuery &= "&dbPanelID=" & PropPanelID
             End If
             ' The browser fills the form, less a fixed margin for the border and caption.
             frmPanelBuilder.wb.Width = frmPanelBuilder.Width - 8
             frmPanelBuilder.wb.Height = frmPanelBuilder.Height - 28
-            frmPanelBuilder.wb.Navigate2(oPanel.PanelBuilder & QueryCurrentPageCss)
+            frmPanelBuilder.wb.Navigate2(oPanel.PanelBuilder & BuilderQuery)
             ' The dialog is modal. Its results are read from the form's text boxes after it
             ' closes.
             frmPanelBuilder.ShowDialog()
@@ -281,10 +281,10 @@ Public Class UltimatePanelDesigner
         Dim Result As String
         Dim root As String
         Dim ProjectPath As String = GetProjectFullName(DTE)
-        Dim FirstSlashPos As Integer = ProjectPath.LastIndexOf("\")
+        Dim LastSlashPos As Integer = ProjectPath.LastIndexOf("\")
         ' The project path needs at least two backslashes.
-        Dim SecondSlashPos As Integer = ProjectPath.LastIndexOf("\", CInt(FirstSlashPos) - 1)
-        root = ProjectPath.Substring(0, SecondSlashPos)
+        Dim ParentSlashPos As Integer = ProjectPath.LastIndexOf("\", CInt(LastSlashPos) - 1)
+        root = ProjectPath.Substring(0, ParentSlashPos)
         Result = DTE.ActiveDocument.Path
         Result = Result.Substring(root.Length)
         Result = Result.Replace("\", "/")
@@ -299,12 +299,12 @@ Public Class UltimatePanelDesigner
         Dim ActiveDocPath As String = DTE.ActiveDocument.Path
         Dim proj As EnvDTE.Project
         Dim ProjectFullName As String
-        Dim FirstSlashPos As Integer
+        Dim LastSlashPos As Integer
         Dim root As String
         For Each proj In DTE.Solution.Projects
             ProjectFullName = proj.FullName
-            FirstSlashPos = ProjectFullName.LastIndexOf("\")
-            root = ProjectFullName.Substring(0, FirstSlashPos + 1)
+            LastSlashPos = ProjectFullName.LastIndexOf("\")
+            root = ProjectFullName.Substring(0, LastSlashPos + 1)
             If ActiveDocPath.IndexOf(root) > -1 Then
                 Exit For
             End If

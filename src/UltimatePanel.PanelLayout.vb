@@ -237,14 +237,14 @@ Partial Public Class UltimatePanel
         If _panelGroupHeight <> "" Then
             heightUsed = True
         Else
-            Dim m_GH As String
+            Dim groupHeight As String
             Dim i, imax As Integer, groupNode As XmlNode
             Dim groupNodes As XmlNodeList = panelNode.ChildNodes
             imax = groupNodes.Count
             For i = 0 To imax - 1
                 groupNode = groupNodes(i)
-                m_GH = GetGroupProperty("GroupHeight", groupNode.FirstChild)
-                If m_GH <> "" Then
+                groupHeight = GetGroupProperty("GroupHeight", groupNode.FirstChild)
+                If groupHeight <> "" Then
                     heightUsed = True
                     Exit For
                 End If
@@ -300,7 +300,7 @@ Partial Public Class UltimatePanel
     ''' and its image gets panelId &amp; "SHI"; the handlers below refer to these IDs.
     ''' </summary>
     Private Sub CreateShowHideCell(ByVal output As HtmlTextWriter, ByVal panelId As String)
-        Dim moic As String
+        Dim showHideEvents As String
 
         Dim showHideItemImageID As String = panelId & "SHI"
         Dim showHideItemOverImagePath, showHideItemImagePath As String
@@ -318,28 +318,28 @@ Partial Public Class UltimatePanel
             ' The image ID and paths are passed only when an image is configured; otherwise
             ' only the class names go to RYc5pYff.
             If _panelShowHideItemImage <> "" Then
-                moic = " onmouseover=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemOverCssClass & "','" & showHideItemImageID & "','" & showHideItemOverImagePath & "');"" onmouseout=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemCssClass & "','" & showHideItemImageID & "','" & showHideItemImagePath & "');"""
+                showHideEvents = " onmouseover=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemOverCssClass & "','" & showHideItemImageID & "','" & showHideItemOverImagePath & "');"" onmouseout=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemCssClass & "','" & showHideItemImageID & "','" & showHideItemImagePath & "');"""
             Else
-                moic = " onmouseover=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemOverCssClass & "');"" onmouseout=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemCssClass & "');"""
+                showHideEvents = " onmouseover=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemOverCssClass & "');"" onmouseout=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemCssClass & "');"""
             End If
         ElseIf _panelShowHideOnClick = "true" Then
             If _panelShowHideItemImage <> "" Then
-                moic = " onclick=""" & "OajMxac7('" & panelId & "');"" onmouseover=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemOverCssClass & "','" & showHideItemImageID & "','" & showHideItemOverImagePath & "');"" onmouseout=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemCssClass & "','" & showHideItemImageID & "','" & showHideItemImagePath & "');"""
+                showHideEvents = " onclick=""" & "OajMxac7('" & panelId & "');"" onmouseover=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemOverCssClass & "','" & showHideItemImageID & "','" & showHideItemOverImagePath & "');"" onmouseout=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemCssClass & "','" & showHideItemImageID & "','" & showHideItemImagePath & "');"""
             Else
-                moic = " onclick=""" & "OajMxac7('" & panelId & "');"" onmouseover=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemOverCssClass & "');"" onmouseout=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemCssClass & "');"""
+                showHideEvents = " onclick=""" & "OajMxac7('" & panelId & "');"" onmouseover=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemOverCssClass & "');"" onmouseout=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemCssClass & "');"""
             End If
         Else
             ' In hover mode, Qcloy2e8 is added to mouseover and KwfItwy6 to mouseout, after
             ' the restyling.
             If _panelShowHideItemImage <> "" Then
-                moic = " onmouseover=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemOverCssClass & "','" & showHideItemImageID & "','" & showHideItemOverImagePath & "');" & "Qcloy2e8('" & panelId & "');""" & " onmouseout=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemCssClass & "','" & showHideItemImageID & "','" & showHideItemImagePath & "');" & "KwfItwy6('" & panelId & "');"""
+                showHideEvents = " onmouseover=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemOverCssClass & "','" & showHideItemImageID & "','" & showHideItemOverImagePath & "');" & "Qcloy2e8('" & panelId & "');""" & " onmouseout=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemCssClass & "','" & showHideItemImageID & "','" & showHideItemImagePath & "');" & "KwfItwy6('" & panelId & "');"""
             Else
-                moic = " onmouseover=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemOverCssClass & "');" & "Qcloy2e8('" & panelId & "');""" & " onmouseout=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemCssClass & "');" & "KwfItwy6('" & panelId & "');"""
+                showHideEvents = " onmouseover=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemOverCssClass & "');" & "Qcloy2e8('" & panelId & "');""" & " onmouseout=""" & "RYc5pYff('" & panelId & "SH','" & _panelShowHideItemCssClass & "');" & "KwfItwy6('" & panelId & "');"""
             End If
         End If
 
         outStr.Append("<TD valign=" & _panelShowHideItemVerticalAlign.ToLower & ">")
-        outStr.Append("<TABLE id=" & panelId & "SH class=" & _panelShowHideItemCssClass & " border=0 cellpadding=0 cellspacing=0" & moic & "><TR><TD>")
+        outStr.Append("<TABLE id=" & panelId & "SH class=" & _panelShowHideItemCssClass & " border=0 cellpadding=0 cellspacing=0" & showHideEvents & "><TR><TD>")
         ' The image replaces the caption; the two are never both shown.
         If _panelShowHideItemImage <> "" Then
             outStr.Append("<IMG id=" & showHideItemImageID & " src='" & showHideItemImagePath & "'>")
@@ -357,7 +357,7 @@ Partial Public Class UltimatePanel
     ''' </summary>
     Private Sub CreatePanel(ByVal output As HtmlTextWriter, ByRef panelNode As XmlNode, ByVal panelId As String)
         Dim panelStyle As String
-        Dim moft As String
+        Dim contentEvents As String
         If _panelAutoFillFrame <> "true" Then
             panelStyle = CreatePanelPositionStyle()
             outStr.Append("<DIV id=" & panelId & " class=" & _panelPanelCssClass & " style='" & panelStyle & "'>" & Environment.NewLine)
@@ -370,9 +370,9 @@ Partial Public Class UltimatePanel
             ' In hover mode the content cell also gets the Qcloy2e8/KwfItwy6 pair, so moving
             ' from the tab onto the content triggers the same calls.
             If _panelShowHide = "true" And _panelShowHideOnClick = "" And Page.ID <> "BelleviaPanelBuilder" Then
-                moft = " onmouseover=""" & "Qcloy2e8('" & panelId & "');" & """ onmouseout=""" & "KwfItwy6('" & panelId & "');"""
+                contentEvents = " onmouseover=""" & "Qcloy2e8('" & panelId & "');" & """ onmouseout=""" & "KwfItwy6('" & panelId & "');"""
             End If
-            outStr.Append("<TD" & moft & "><DIV id=" & panelId & "D>")
+            outStr.Append("<TD" & contentEvents & "><DIV id=" & panelId & "D>")
         Else
             outStr.Append("<TABLE id=" & panelId & " class=" & _panelPanelCssClass & " style='position:relative;left:0px;top:0px;' align=center valign=top border=0 cellpadding=0 cellspacing=0 height=100% width=100%><TR valign=top><TD width=100%><DIV id=" & panelId & "D>" & Environment.NewLine)
         End If

@@ -290,7 +290,7 @@ Partial Public Class UltimatePanel
     End Sub
 
     Protected Overloads Overrides Sub Render(ByVal output As System.Web.UI.HtmlTextWriter)
-        Dim _showHideBehaviour As String
+        Dim showHideArguments As String
 
         Dim ErrorOut As Boolean = False
         Dim ErrorMessage As String = ""
@@ -519,16 +519,16 @@ Partial Public Class UltimatePanel
                         ' slips. Otherwise the tail stays empty, because an unset String
                         ' concatenates as "".
                         If _panelShowHide = "true" And Me.Page.ID <> "BelleviaPanelBuilder" Then
-                            _showHideBehaviour = ",'" & MyBase.ID & "SH','" & _panelShowHidePosition & "'," & _panelShowTimeout & "," & _panelHideTimeout
+                            showHideArguments = ",'" & MyBase.ID & "SH','" & _panelShowHidePosition & "'," & _panelShowTimeout & "," & _panelHideTimeout
                             If _panelPanelSlip = "true" Then
-                                _showHideBehaviour = _showHideBehaviour & "," & _panelPanelSlipIncrement & "," & _panelPanelSlipTimeout
+                                showHideArguments = showHideArguments & "," & _panelPanelSlipIncrement & "," & _panelPanelSlipTimeout
                             End If
                         End If
 
                         ' The argument order must match the client function's parameters.
                         ' Every value is sent quoted, and layoutId is empty unless persistence
                         ' is on. CleanupOutput later drops the empty ones at the tail.
-                        outStr.Append("yyI8VzLq('" & MyBase.ID & "','" & _panelAutoScrollHorizontal & "','" & _panelAutoScrollVertical & "','" & _panelAutoScrollTimeout & "','" & _panelSmoothIncrement & "','" & _panelSmoothTimeout & "','" & MyBase.ID & "D', '" & _panelAutoFillFrame & "','" & _panelGroupSlip & "','" & _panelGroupSlipIncrement & "','" & _panelGroupSlipTimeout & "','" & _panelMultiGroupOpen & "','" & _panelGroupSpacing & "','" & _panelClientPersistence & "','" & layoutId & "','" & _panelGroupDrag & "','" & _panelGroupHeight & "','" & _panelPanelOverlay & "'" & _showHideBehaviour & ");")
+                        outStr.Append("yyI8VzLq('" & MyBase.ID & "','" & _panelAutoScrollHorizontal & "','" & _panelAutoScrollVertical & "','" & _panelAutoScrollTimeout & "','" & _panelSmoothIncrement & "','" & _panelSmoothTimeout & "','" & MyBase.ID & "D', '" & _panelAutoFillFrame & "','" & _panelGroupSlip & "','" & _panelGroupSlipIncrement & "','" & _panelGroupSlipTimeout & "','" & _panelMultiGroupOpen & "','" & _panelGroupSpacing & "','" & _panelClientPersistence & "','" & layoutId & "','" & _panelGroupDrag & "','" & _panelGroupHeight & "','" & _panelPanelOverlay & "'" & showHideArguments & ");")
 
                         ' Group and item insert calls must follow the initialisation call,
                         ' groups first.

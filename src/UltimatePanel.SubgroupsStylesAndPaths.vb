@@ -30,14 +30,15 @@ Partial Public Class UltimatePanel
     ''' </summary>
     Private Sub CreateSubgroupHeaderItem(ByVal output As HtmlTextWriter, ByVal groupNode As XmlNode, ByVal itemNode As XmlNode, ByVal itemId As String, ByRef subgroupOpen As Boolean)
         Dim itemCssClass As String
+        Dim itemOverCssClass As String
         Dim toolTip As String
         Dim onMouseOver As String
         Dim onMouseOut As String
         Dim onClick As String
         Dim iconOnClick As String
-        Dim imageUrl As String
-        Dim onClickForImage As String
-        Dim imageToolTip As String
+        Dim imageId As String
+        Dim imageOverPath As String
+        Dim imagePath As String
         Dim hotKey As String
         Dim itemType As String
 
@@ -65,13 +66,13 @@ Partial Public Class UltimatePanel
                 ' contrast, are off only for "False", so the two kinds of flag are tested
                 ' differently.
                 If (_panelHighlightPath = "true") Then
-                    Dim tmpId As String
-                    tmpId = GetItemProperty("ID", itemNode)
-                    If (tmpId = _curPageItemId) Then
+                    Dim currentItemId As String
+                    currentItemId = GetItemProperty("ID", itemNode)
+                    If (currentItemId = _curPageItemId) Then
                         highlightItem = True
                         'initially open
                         subgroupOpen = True
-                    ElseIf CheckItemOnPath(tmpId) Then
+                    ElseIf CheckItemOnPath(currentItemId) Then
                         'initially open
                         subgroupOpen = True
                     End If
@@ -97,12 +98,12 @@ Partial Public Class UltimatePanel
                     End If
                 End If
 
-                onMouseOver = GetItemProperty("ItemOverCssClass", itemNode)
-                If (onMouseOver = "") Then
-                    onMouseOver = GetGroupProperty("DefaultItemOverCssClass", groupNode)
+                itemOverCssClass = GetItemProperty("ItemOverCssClass", itemNode)
+                If (itemOverCssClass = "") Then
+                    itemOverCssClass = GetGroupProperty("DefaultItemOverCssClass", groupNode)
                 End If
-                If (onMouseOver = "") Then
-                    onMouseOver = _panelDefaultItemOverCssClass
+                If (itemOverCssClass = "") Then
+                    itemOverCssClass = _panelDefaultItemOverCssClass
                 End If
             Else
                 ' Disabled items skip the hover class and path highlighting. Their class comes
@@ -115,9 +116,9 @@ Partial Public Class UltimatePanel
 
             itemType = GetItemProperty("Type", itemNode)
             If (itemType = "Image") Then
-                GetItemImageProperties(itemNode, itemId, highlightItem, imageUrl, imageToolTip, onClickForImage)
+                GetItemImageProperties(itemNode, itemId, highlightItem, imageId, imagePath, imageOverPath)
             Else
-                imageUrl = ""
+                imageId = ""
             End If
 
             Dim itemWidth As String
@@ -139,18 +140,18 @@ Partial Public Class UltimatePanel
             End If
 
             'LeftIcon
-            Dim leftIconStyle As String
-            Dim leftIconImageUrl As String
-            Dim leftIconToolTip As String
-            Dim leftIconOnClick As String
-            GetSubgroupHeaderIconProperties(groupNode, itemNode, itemId, "LeftIcon", leftIconOnClick, leftIconImageUrl, leftIconStyle, leftIconToolTip)
+            Dim leftIconOpenPath As String
+            Dim leftIconClosedPath As String
+            Dim leftIconWidth As String
+            Dim leftIconId As String
+            GetSubgroupHeaderIconProperties(groupNode, itemNode, itemId, "LeftIcon", leftIconId, leftIconClosedPath, leftIconOpenPath, leftIconWidth)
 
             'RightIcon
-            Dim rightIconStyle As String
-            Dim rightIconImageUrl As String
-            Dim rightIconToolTip As String
-            Dim rightIconOnClick As String
-            GetSubgroupHeaderIconProperties(groupNode, itemNode, itemId, "RightIcon", rightIconOnClick, rightIconImageUrl, rightIconStyle, rightIconToolTip)
+            Dim rightIconOpenPath As String
+            Dim rightIconClosedPath As String
+            Dim rightIconWidth As String
+            Dim rightIconId As String
+            GetSubgroupHeaderIconProperties(groupNode, itemNode, itemId, "RightIcon", rightIconId, rightIconClosedPath, rightIconOpenPath, rightIconWidth)
 
             If (enabledMode <> "False") Then
                 Dim itemStatus As String = GetItemProperty("ItemStatus", itemNode)
@@ -169,7 +170,7 @@ Partial Public Class UltimatePanel
                 hotKey = GetItemProperty("HotKey", itemNode)
                 ' Queues a client call for this header in _insertItemStr. The arguments are
                 ' positional, so the count and order of the quoted values must not change.
-                _insertItemStr.Append("h7cfp8v5('" + _curGroupHeaderId + "','" + itemId + "','" + itemCssClass + "','" + onMouseOver + "','" + leftIconOnClick + "','','','" + rightIconOnClick + "','','','" + itemId + "S','" + leftIconStyle + "','" + leftIconImageUrl + "','" + rightIconStyle + "','" + rightIconImageUrl + "','" + hotKey + "','" + imageUrl + "','" + imageToolTip + "','" + onClickForImage + "','','','','','','');")
+                _insertItemStr.Append("h7cfp8v5('" + _curGroupHeaderId + "','" + itemId + "','" + itemCssClass + "','" + itemOverCssClass + "','" + leftIconId + "','','','" + rightIconId + "','','','" + itemId + "S','" + leftIconOpenPath + "','" + leftIconClosedPath + "','" + rightIconOpenPath + "','" + rightIconClosedPath + "','" + hotKey + "','" + imageId + "','" + imagePath + "','" + imageOverPath + "','','','','','','');")
                 ' A highlighted item gets no click handler at all when DisableSelectedItem is
                 ' "true". This drops both the expand call and the item's own onclick.
                 If ((highlightItem = True And _panelDisableSelectedItem = "true")) Then
@@ -212,25 +213,25 @@ Partial Public Class UltimatePanel
                 ' The id and mouse handlers are put in front of any click handler, so a single
                 ' attribute string carries all of them to the TABLE tag or to the cells.
                 onClick = " id=" + itemId + onMouseOver + onMouseOut + onClick
-                If (leftIconOnClick <> "") Then
+                If (leftIconId <> "") Then
                     iconOnClick = " onclick=""CoXZkop3('" + itemId + "');"""
                 End If
             End If
             ' This line also runs for disabled items. They get their class but no id or handlers.
             onClick = " class=" + itemCssClass + onClick
 
-            Dim itemAlign As String
-            Dim tableVAlign As String
-            Dim onMouseOver2 As String
-            Dim tableHeight As String
-            GetItemAlignAndOver(groupNode, itemNode, itemAlign, tableVAlign, onMouseOver2, tableHeight)
+            Dim itemNowrap As String
+            Dim itemAlign_TABLE As String
+            Dim itemAlign_TR As String
+            Dim itemOver_TABLE As String
+            GetItemAlignAndOver(groupNode, itemNode, itemNowrap, itemAlign_TABLE, itemAlign_TR, itemOver_TABLE)
             ' In caption-only mode the id, class and handlers stay in onClick so CreateItemCells
             ' can place them on the cells. Otherwise they go on the TABLE tag and are cleared
             ' here, so they are not written a second time.
             If (GetItemApplyCaptionOnly(groupNode, itemNode)) Then
-                outStr.Append("<TABLE " + tableVAlign + tableHeight + "border=0 cellpadding=0 cellspacing=0>" + Environment.NewLine)
+                outStr.Append("<TABLE " + itemAlign_TABLE + itemOver_TABLE + "border=0 cellpadding=0 cellspacing=0>" + Environment.NewLine)
             Else
-                outStr.Append("<TABLE " + tableVAlign + tableHeight + "border=0 cellpadding=0 cellspacing=0" + onClick + ">" + Environment.NewLine)
+                outStr.Append("<TABLE " + itemAlign_TABLE + itemOver_TABLE + "border=0 cellpadding=0 cellspacing=0" + onClick + ">" + Environment.NewLine)
                 onClick = ""
                 iconOnClick = ""
             End If
@@ -239,20 +240,20 @@ Partial Public Class UltimatePanel
             If (toolTip <> "") Then
                 toolTip = " title='" + toolTip + "'"
             End If
-            outStr.Append("<TR " + onMouseOver2 + toolTip + ">" + Environment.NewLine)
+            outStr.Append("<TR " + itemAlign_TR + toolTip + ">" + Environment.NewLine)
 
-            ' When open, both icon variables take the value returned in the style slot. When
-            ' closed, both take the value from the image URL slot. CreateItemCells thus gets the
-            ' icon for the initial state whichever argument it reads.
+            ' When open, both icon variables take the open path. When closed, both take the closed
+            ' path. CreateItemCells thus gets the icon for the initial state whichever argument it
+            ' reads.
             If (subgroupOpen) Then
-                leftIconImageUrl = leftIconStyle
-                rightIconImageUrl = rightIconStyle
+                leftIconClosedPath = leftIconOpenPath
+                rightIconClosedPath = rightIconOpenPath
             Else
-                leftIconStyle = leftIconImageUrl
-                rightIconStyle = rightIconImageUrl
+                leftIconOpenPath = leftIconClosedPath
+                rightIconOpenPath = rightIconClosedPath
             End If
 
-            CreateItemCells(itemNode, itemId, itemType, itemWidth, itemHeight, itemAlign, imageUrl, imageToolTip, onClickForImage, leftIconOnClick, leftIconImageUrl, leftIconStyle, leftIconToolTip, rightIconOnClick, rightIconImageUrl, rightIconStyle, rightIconToolTip, "", iconOnClick, onClick)
+            CreateItemCells(itemNode, itemId, itemType, itemWidth, itemHeight, itemNowrap, imageId, imagePath, imageOverPath, leftIconId, leftIconClosedPath, leftIconOpenPath, leftIconWidth, rightIconId, rightIconClosedPath, rightIconOpenPath, rightIconWidth, "", iconOnClick, onClick)
 
             outStr.Append("</TR>" + Environment.NewLine)
             outStr.Append("</TABLE>" + Environment.NewLine)
@@ -323,7 +324,7 @@ Partial Public Class UltimatePanel
                 If (contentsNode.HasChildNodes) Then
                     'Create filter script for this section
 
-                    'Use the HuddleItemIdG id for section (G identifies it as a group/subgroup)
+                    'Use the group body's id for section (G identifies it as a group/subgroup)
                     groupId = Me.ID + "H" + CStr(groupNum + 1) + "G"
 
                     Dim itemNode As XmlNode

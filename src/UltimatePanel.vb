@@ -164,27 +164,27 @@ Partial Public Class UltimatePanel : Inherits WebControl : Implements IPostBackE
         ' The database is queried only when no DataSet was assigned and both the connection string
         ' and the panel ID are set. An assigned DataSource always wins and is not reloaded.
         If _dataSource Is Nothing And DatabaseConnStr <> "" And DatabasePanelID <> "" Then
-            Dim da1 As New OleDbDataAdapter("SELECT * FROM BelleviaPanel WHERE (ID = ?)", DatabaseConnStr)
+            Dim panelAdapter As New OleDbDataAdapter("SELECT * FROM BelleviaPanel WHERE (ID = ?)", DatabaseConnStr)
             ' OLE DB parameters are positional: the "?" markers are filled in the order the
             ' parameters are added, and the names are not used for matching.
-            da1.SelectCommand.Parameters.Add(New OleDbParameter("ID", DatabasePanelID))
-            Dim da2 As New OleDbDataAdapter("SELECT * FROM BelleviaPanelGroup WHERE (PanelID = ?)", DatabaseConnStr)
-            da2.SelectCommand.Parameters.Add(New OleDbParameter("PanelID", DatabasePanelID))
+            panelAdapter.SelectCommand.Parameters.Add(New OleDbParameter("ID", DatabasePanelID))
+            Dim groupAdapter As New OleDbDataAdapter("SELECT * FROM BelleviaPanelGroup WHERE (PanelID = ?)", DatabaseConnStr)
+            groupAdapter.SelectCommand.Parameters.Add(New OleDbParameter("PanelID", DatabasePanelID))
             ' Items come back grouped by parent and sorted by SortOrder. SortOrder is not written
             ' into the XML, so this query order is the only source of sibling order.
-            Dim da3 As New OleDbDataAdapter("SELECT * FROM BelleviaPanelItem WHERE (PanelID = ?) ORDER BY ParentItemID, SortOrder", DatabaseConnStr)
-            da3.SelectCommand.Parameters.Add(New OleDbParameter("PanelID", DatabasePanelID))
+            Dim itemAdapter As New OleDbDataAdapter("SELECT * FROM BelleviaPanelItem WHERE (PanelID = ?) ORDER BY ParentItemID, SortOrder", DatabaseConnStr)
+            itemAdapter.SelectCommand.Parameters.Add(New OleDbParameter("PanelID", DatabasePanelID))
             _dataSource = New DataSet("UltimatePanel")
             ' Each Fill opens and closes its own connection. The table names given here must match
             ' the names looked up below.
-            da1.Fill(_dataSource, "BelleviaPanel")
-            da2.Fill(_dataSource, "BelleviaPanelGroup")
-            da3.Fill(_dataSource, "BelleviaPanelItem")
+            panelAdapter.Fill(_dataSource, "BelleviaPanel")
+            groupAdapter.Fill(_dataSource, "BelleviaPanelGroup")
+            itemAdapter.Fill(_dataSource, "BelleviaPanelItem")
         End If
 
         If Not _dataSource Is Nothing Then
             Dim columnHeader As String
-            Dim columnNull As String
+            Dim columnValue As String
             Dim certainColumn As DataColumn
             Dim certainRow As DataRow
             Dim mySB As New StringBuilder
@@ -226,18 +226,18 @@ Partial Public Class UltimatePanel : Inherits WebControl : Implements IPostBackE
                 ' panel column becomes an attribute with its value, escaped for XML, between
                 ' double quotes.
                 If Convert.IsDBNull(certainRow.Item(certainColumn)) Then
-                    columnNull = ""
+                    columnValue = ""
                 Else
                     columnHeader = certainColumn.ColumnName
                     If columnHeader = "ID" Or columnHeader = "xmltag" Then
-                        columnNull = ""
+                        columnValue = ""
                     Else
-                        columnNull = certainRow.Item(certainColumn)
+                        columnValue = certainRow.Item(certainColumn)
                     End If
                 End If
 
-                If columnNull <> "" Then
-                    mySB.Append(columnHeader & "=""" & System.Security.SecurityElement.Escape(columnNull) & """ ")
+                If columnValue <> "" Then
+                    mySB.Append(columnHeader & "=""" & System.Security.SecurityElement.Escape(columnValue) & """ ")
                 End If
             Next
             mySB.Append(">" & Environment.NewLine)
@@ -260,7 +260,7 @@ Partial Public Class UltimatePanel : Inherits WebControl : Implements IPostBackE
     ''' sub-group.
     ''' </summary>
     Private Sub CreateItemXML(ByVal parentItemId As String, ByVal parentGroupId As String, ByRef sbPanel As StringBuilder)
-        Dim columnNull, colName As String
+        Dim columnValue, colName As String
         Dim childItemRow, certainRow As DataRow
         Dim childItemCol, certainColumn As DataColumn
         Dim certainGroupRow As DataRow()
@@ -289,19 +289,19 @@ Partial Public Class UltimatePanel : Inherits WebControl : Implements IPostBackE
                     'Loop through the columns in a group table
                     For Each certainColumn In tblGroup.Columns
                         If Convert.IsDBNull(certainRow.Item(certainColumn)) Then
-                            columnNull = ""
+                            columnValue = ""
                         Else
                             colName = certainColumn.ColumnName
                             ' The group's key columns are not written as attributes.
                             If colName = "ID" Or colName = "PanelID" Then
-                                columnNull = ""
+                                columnValue = ""
                             Else
-                                columnNull = certainRow.Item(certainColumn)
+                                columnValue = certainRow.Item(certainColumn)
                             End If
                         End If
 
-                        If columnNull <> "" Then
-                            sbPanel.Append(colName & "=""" & System.Security.SecurityElement.Escape(columnNull) & """ ")
+                        If columnValue <> "" Then
+                            sbPanel.Append(colName & "=""" & System.Security.SecurityElement.Escape(columnValue) & """ ")
                         End If
                     Next
 
@@ -317,20 +317,20 @@ Partial Public Class UltimatePanel : Inherits WebControl : Implements IPostBackE
                 'Loop through the columns in an item table
                 For Each childItemCol In tblItem.Columns
                     If Convert.IsDBNull(childItemRow.Item(childItemCol)) Then
-                        columnNull = ""
+                        columnValue = ""
                     Else
                         colName = childItemCol.ColumnName
                         ' These columns only place the item in the tree. ID is kept, so each Item
                         ' carries its ID.
                         If colName = "PanelID" Or colName = "GroupID" Or colName = "ParentItemID" Or colName = "SortOrder" Then
-                            columnNull = ""
+                            columnValue = ""
                         Else
-                            columnNull = childItemRow.Item(childItemCol)
+                            columnValue = childItemRow.Item(childItemCol)
                         End If
                     End If
 
-                    If columnNull <> "" Then
-                        sbPanel.Append(colName & "=""" & System.Security.SecurityElement.Escape(columnNull) & """ ")
+                    If columnValue <> "" Then
+                        sbPanel.Append(colName & "=""" & System.Security.SecurityElement.Escape(columnValue) & """ ")
                     End If
                 Next
 
@@ -371,18 +371,18 @@ Partial Public Class UltimatePanel : Inherits WebControl : Implements IPostBackE
                                 'Loop through the columns in the group table
                                 For Each certainColumn In tblGroup.Columns
                                     If Convert.IsDBNull(certainRow.Item(certainColumn)) Then
-                                        columnNull = ""
+                                        columnValue = ""
                                     Else
                                         colName = certainColumn.ColumnName
                                         If colName = "ID" Or colName = "PanelID" Then
-                                            columnNull = ""
+                                            columnValue = ""
                                         Else
-                                            columnNull = certainRow.Item(certainColumn)
+                                            columnValue = certainRow.Item(certainColumn)
                                         End If
                                     End If
 
-                                    If columnNull <> "" Then
-                                        sbPanel.Append(colName & "=""" & System.Security.SecurityElement.Escape(columnNull) & """ ")
+                                    If columnValue <> "" Then
+                                        sbPanel.Append(colName & "=""" & System.Security.SecurityElement.Escape(columnValue) & """ ")
                                     End If
                                 Next
                             End If
