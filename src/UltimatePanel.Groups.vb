@@ -217,27 +217,27 @@ Partial Public Class UltimatePanel
                 ' The client function takes its arguments by position. In fixed-height or
                 ' auto-fill mode some of these locals are never assigned, and VB joins a
                 ' Nothing string as empty text.
-                _insertGroupStr.Append(("n74P882p('" & panelId & "','" & groupHeaderId & "','" & groupId & "','" & groupHeaderCssClass & "','" & groupHeaderOverCssClass & "','" & groupImageId & "','" & groupImagePath & "','" & groupImageOverPath & "','" & groupLeftIconId & "','" & groupLeftIconPath & "','" & groupLeftIconOverPath & "','" & groupRightIconId & "','" & groupRightIconPath & "','" & groupRightIconOverPath & "','" & itemState & "','" & groupHeight & "','" & adjustHeight & "','" & hideScrollBars & "','" & hotKey & "');"))
+                _insertGroupStr.Append("n74P882p('" & panelId & "','" & groupHeaderId & "','" & groupId & "','" & groupHeaderCssClass & "','" & groupHeaderOverCssClass & "','" & groupImageId & "','" & groupImagePath & "','" & groupImageOverPath & "','" & groupLeftIconId & "','" & groupLeftIconPath & "','" & groupLeftIconOverPath & "','" & groupRightIconId & "','" & groupRightIconPath & "','" & groupRightIconOverPath & "','" & itemState & "','" & groupHeight & "','" & adjustHeight & "','" & hideScrollBars & "','" & hotKey & "');")
                 CreateItemTarget(groupNode, groupHeaderId)
 
                 ' group header
                 Dim groupStyle As String
                 If _panelMultiGroupOpen = "" Then
-                    outStr.Append(("<DIV id=" & groupHeaderId & " class=" & groupHeaderCssClass & " style='position:relative;" & cursorStyle & "'" & cursorMouseDown & itemOnClick & ">" & Environment.NewLine))
+                    outStr.Append("<DIV id=" & groupHeaderId & " class=" & groupHeaderCssClass & " style='position:relative;" & cursorStyle & "'" & cursorMouseDown & itemOnClick & ">" & Environment.NewLine)
                     CreateGroupHeaderItem(output, panelNode, groupNode, groupHeaderId, groupHeaderCssClass, groupImageId, groupImageOverPath, groupImagePath, groupLeftIconId, groupLeftIconOverPath, groupLeftIconPath, groupLeftIconWidth, groupRightIconId, groupRightIconOverPath, groupRightIconPath, groupRightIconWidth)
                     ' Opens a single-quoted style attribute that the group body DIV closes
                     ' after the width. Anything added to the body style must go before that
                     ' closing quote.
                     groupStyle = " style='display:none;"
                 Else
-                    outStr.Append(("<DIV id=" & groupHeaderId & " class=" & groupHeaderOverCssClass & " style='position:relative;" & cursorStyle & "'" & cursorMouseDown & itemOnClick & ">" & Environment.NewLine))
+                    outStr.Append("<DIV id=" & groupHeaderId & " class=" & groupHeaderOverCssClass & " style='position:relative;" & cursorStyle & "'" & cursorMouseDown & itemOnClick & ">" & Environment.NewLine)
                     ' The image and icon paths are passed in the opposite order from the
                     ' single-open call above. Keep both calls in step with the parameter order
                     ' of CreateGroupHeaderItem.
                     CreateGroupHeaderItem(output, panelNode, groupNode, groupHeaderId, groupHeaderOverCssClass, groupImageId, groupImagePath, groupImageOverPath, groupLeftIconId, groupLeftIconPath, groupLeftIconOverPath, groupLeftIconWidth, groupRightIconId, groupRightIconPath, groupRightIconOverPath, groupRightIconWidth)
                     groupStyle = " style='display:block;"
                 End If
-                outStr.Append(("</DIV>" & Environment.NewLine))
+                outStr.Append("</DIV>" & Environment.NewLine)
 
                 Dim overflow As String
                 ' Hidden scroll bars drop overflow:auto. Netscape-type browsers then get no
@@ -253,7 +253,7 @@ Partial Public Class UltimatePanel
                 End If
 
                 ' group body
-                outStr.Append(("<DIV id=" & groupId & " class=" & groupCssClass & groupStyle & overflow & groupHeightStyle & groupWidth & "'>" & Environment.NewLine))
+                outStr.Append("<DIV id=" & groupId & " class=" & groupCssClass & groupStyle & overflow & groupHeightStyle & groupWidth & "'>" & Environment.NewLine)
                 If (groupNode.HasChildNodes) Then
 
                     Dim marqueeTag As String = GetGroupProperty("Marquee", groupNode.FirstChild)
@@ -266,9 +266,9 @@ Partial Public Class UltimatePanel
                         marqueeScrollAmount = GetGroupProperty("Marquee_ScrollAmount", groupNode.FirstChild)
                         marqueeScrollAmountOver = GetGroupProperty("Marquee_ScrollAmountOver", groupNode.FirstChild)
 
-                        outStr.Append(("<MARQUEE id=Marquee_" & groupId & " onmouseover=""VGQSDhIy('Marquee_" & groupId & "', " & marqueeScrollAmountOver & ")"" onmouseout=""VGQSDhIy('Marquee_" & groupId & "', " & marqueeScrollAmount & ")"""))
-                        outStr.Append((CreateMarqueeStyle(groupNode.FirstChild)))
-                        outStr.Append((">"))
+                        outStr.Append("<MARQUEE id=Marquee_" & groupId & " onmouseover=""VGQSDhIy('Marquee_" & groupId & "', " & marqueeScrollAmountOver & ")"" onmouseout=""VGQSDhIy('Marquee_" & groupId & "', " & marqueeScrollAmount & ")""")
+                        outStr.Append(CreateMarqueeStyle(groupNode.FirstChild))
+                        outStr.Append(">")
                     End If
 
                     Dim htmlContent As String = GetGroupProperty("HtmlContent", groupNode.FirstChild)
@@ -284,12 +284,12 @@ Partial Public Class UltimatePanel
                     End If
                 End If
 
-                outStr.Append(("</DIV>" & Environment.NewLine))
+                outStr.Append("</DIV>" & Environment.NewLine)
 
                 ' The last-group test uses the node position. When the final node is hidden, a
                 ' spacer is still written after the last group that was shown.
                 If _panelGroupSpacing <> "0" And i <> groupNodeCount - 1 Then
-                    outStr.Append(("<DIV style='position:relative;left:0px;top:0px;overflow:hidden;height:" & _panelGroupSpacing & "'></DIV>" & Environment.NewLine))
+                    outStr.Append("<DIV style='position:relative;left:0px;top:0px;overflow:hidden;height:" & _panelGroupSpacing & "'></DIV>" & Environment.NewLine)
                 End If
             End If
         Next
@@ -607,11 +607,11 @@ Partial Public Class UltimatePanel
                         style = style & "'"
 
                         'Recursively call this function to handle child items
-                        outStr.Append(("<DIV id=" & itemId & "S " & style & ">" & Environment.NewLine))
+                        outStr.Append("<DIV id=" & itemId & "S " & style & ">" & Environment.NewLine)
                         ' Recurses into the item's first child, the same layout rule as for
                         ' groups. Nesting depth is bounded only by the XML.
                         CreateItems(output, itemNode.FirstChild, itemId)
-                        outStr.Append(("</DIV>" & Environment.NewLine))
+                        outStr.Append("</DIV>" & Environment.NewLine)
                     End If
                 Else
                     CreateGroupItem(output, groupNode, itemNode, itemId)
@@ -632,7 +632,7 @@ Partial Public Class UltimatePanel
             If itemURL <> "" Then
                 ' The item URL is prefixed with the panel base URL.
                 itemURL = AddBasePathToItemPath(itemURL, _panelBaseURL)
-                outStr.Append(("<a id=" & itemId & "_a href='" & itemURL & "' target='" & itemTarget & "'></a>" & Environment.NewLine))
+                outStr.Append("<a id=" & itemId & "_a href='" & itemURL & "' target='" & itemTarget & "'></a>" & Environment.NewLine)
             End If
         End If
     End Sub

@@ -283,7 +283,7 @@ Public Class UltimatePanelDesigner
         Dim ProjectPath As String = GetProjectFullName(DTE)
         Dim LastSlashPos As Integer = ProjectPath.LastIndexOf("\")
         ' The project path needs at least two backslashes.
-        Dim ParentSlashPos As Integer = ProjectPath.LastIndexOf("\", CInt(LastSlashPos) - 1)
+        Dim ParentSlashPos As Integer = ProjectPath.LastIndexOf("\", LastSlashPos - 1)
         root = ProjectPath.Substring(0, ParentSlashPos)
         Result = DTE.ActiveDocument.Path
         Result = Result.Substring(root.Length)
@@ -316,8 +316,7 @@ Public Class UltimatePanelDesigner
         Dim DocName As String = DTE.ActiveDocument.Name
         ' The name is cut at the first dot, so "a.b.aspx" gives "a".
         Dim DotPos As Integer = DocName.IndexOf(".")
-        Dim Result As String = DocName.Substring(0, DotPos)
-        Return Result
+        Return DocName.Substring(0, DotPos)
     End Function
 
 End Class

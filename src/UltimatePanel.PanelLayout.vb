@@ -66,7 +66,7 @@ Partial Public Class UltimatePanel
         _panelScriptPath = GetStringPanelProperty("ScriptPath", ScriptPath, panelNode)
         ' Example: "~/scripts" with ApplicationPath "/app" becomes "/app/scripts/". The
         ' trailing slash lets file names be appended directly.
-        If _panelScriptPath <> "" And _panelScriptPath <> "" Then
+        If _panelScriptPath <> "" Then
             If _panelScriptPath.StartsWith("~") Then
                 _panelScriptPath = _panelScriptPath.Replace("~", Page.Request.ApplicationPath.TrimEnd("/"c))
             End If

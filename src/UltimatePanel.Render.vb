@@ -350,8 +350,7 @@ Partial Public Class UltimatePanel
                         Else
                             ' create the panel from the PanelSource xml file
                             If PanelSource <> "" Then
-                                Dim tokenString As String = PanelSource.Substring(0, Math.Min(7, PanelSource.Length))
-                                Dim lowerCaseTokenString As String = tokenString.ToLower()
+                                Dim lowerCaseTokenString As String = PanelSource.Substring(0, Math.Min(7, PanelSource.Length)).ToLower()
                                 If lowerCaseTokenString = "file://" _
                                     Or lowerCaseTokenString = "http://" _
                                     Or lowerCaseTokenString = "https:/" _

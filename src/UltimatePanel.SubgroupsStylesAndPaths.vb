@@ -173,7 +173,7 @@ Partial Public Class UltimatePanel
                 _insertItemStr.Append("h7cfp8v5('" + _curGroupHeaderId + "','" + itemId + "','" + itemCssClass + "','" + itemOverCssClass + "','" + leftIconId + "','','','" + rightIconId + "','','','" + itemId + "S','" + leftIconOpenPath + "','" + leftIconClosedPath + "','" + rightIconOpenPath + "','" + rightIconClosedPath + "','" + hotKey + "','" + imageId + "','" + imagePath + "','" + imageOverPath + "','','','','','','');")
                 ' A highlighted item gets no click handler at all when DisableSelectedItem is
                 ' "true". This drops both the expand call and the item's own onclick.
-                If ((highlightItem = True And _panelDisableSelectedItem = "true")) Then
+                If (highlightItem = True And _panelDisableSelectedItem = "true") Then
                     onClick = ""
                 Else
                     Dim subgroupExpandClick As String
@@ -265,12 +265,7 @@ Partial Public Class UltimatePanel
     ''' document.all because the DXImageTransform progid filters work only in Internet Explorer.
     ''' </summary>
     Private Sub CreateFilterAndTransitionScript(ByRef panelNode As XmlNode)
-        Dim styleStr As StringBuilder = New StringBuilder
-        Dim styleStr1 As String
-
-        styleStr1 = CreateFilterAndTransitionStyles(panelNode).ToString
-
-        styleStr.Append(styleStr1)
+        Dim styleStr As StringBuilder = CreateFilterAndTransitionStyles(panelNode)
 
         If (styleStr.Length > 0) Then
             outStr.Append("if (document.all) {" + Environment.NewLine)

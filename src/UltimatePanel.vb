@@ -207,10 +207,10 @@ Partial Public Class UltimatePanel : Inherits WebControl : Implements IPostBackE
 
             'Add xmltag attribute if exists
             Try
-                If Convert.IsDBNull(certainRow.Item(("xmltag"))) Then
+                If Convert.IsDBNull(certainRow.Item("xmltag")) Then
                     xmlTag = ""
                 Else
-                    xmlTag = certainRow.Item(("xmltag"))
+                    xmlTag = certainRow.Item("xmltag")
                 End If
 
                 If xmlTag <> "" Then
